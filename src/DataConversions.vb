@@ -21,6 +21,11 @@ Public Module DataConversions
     Return CInt(oValue)
   End Function
 
+  Public Function NullToDecimal(oValue As Object, dDefault As Decimal) As Decimal
+    If IsNull(oValue) Then Return dDefault
+    Return CDec(oValue)
+  End Function
+
   Public Function NullToBoolean(oValue As Object) As Boolean
     If IsNull(oValue) Then Return False
     Return CBool(oValue)

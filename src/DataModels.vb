@@ -180,15 +180,16 @@ Public Class ReaderLocationData
 
   ''' <summary>
   ''' Requires location_lat_lng to hold at least one number before any comma. An empty string
-  ''' makes Double.Parse throw FormatException. Parsing uses the current culture's number format.
+  ''' makes Double.Parse throw FormatException. The comma separates latitude and longitude, so the
+  ''' numbers always write the decimal point as '.' and are parsed with the invariant culture.
   ''' </summary>
   Public Function GetLatitude() As Double
-    Return Double.Parse(location_lat_lng.Split(",")(0))
+    Return Double.Parse(location_lat_lng.Split(",")(0), Globalization.CultureInfo.InvariantCulture)
   End Function
 
   Public Function GetLongitude() As Double
     ' Requires a second comma-separated part. "51.5" alone throws IndexOutOfRangeException here.
-    Return Double.Parse(location_lat_lng.Split(",")(1))
+    Return Double.Parse(location_lat_lng.Split(",")(1), Globalization.CultureInfo.InvariantCulture)
   End Function
 
   Public Sub New()
@@ -263,7 +264,7 @@ Public Class MapData
     reference_points = NullToString(dr("reference_points"), "")
     clockwise_rotation_to_north_alignment = NullToString(dr("clockwise_rotation_to_north_alignment"), "")
     ' A NULL scale becomes -1.
-    meters_per_pixel = NullToInteger(dr("meters_per_pixel"), -1)
+    meters_per_pixel = NullToDecimal(dr("meters_per_pixel"), -1)
 
     ' Cleared first so that refilling an existing instance never keeps the previous row's image.
     ba_image = Nothing

@@ -81,16 +81,30 @@ Public Class ModelTests
   End Sub
 
   <Fact>
+  Public Sub LocatesReaderUnderCommaDecimalCulture()
+    Dim oCulture = Globalization.CultureInfo.CurrentCulture
+    Globalization.CultureInfo.CurrentCulture = New Globalization.CultureInfo("de-DE")
+    Try
+      Dim oLocation As New ReaderLocationData(MakeRow("reader_id", 4, "location_lat_lng", "51.5;-0.12"))
+      Assert.Equal(51.5, oLocation.GetLatitude())
+      Assert.Equal(-0.12, oLocation.GetLongitude())
+    Finally
+      Globalization.CultureInfo.CurrentCulture = oCulture
+    End Try
+  End Sub
+
+  <Fact>
   Public Sub LoadsMapWithItsImage()
     Dim aImage = New Byte() {1, 2, 3}
     Dim drMap = MakeRow("id", 2, "name", "Ground floor", "description", DBNull.Value, "height", 600, "width", 800,
       "google_map_json", DBNull.Value, "reference_points", DBNull.Value,
-      "clockwise_rotation_to_north_alignment", DBNull.Value, "meters_per_pixel", 1.5D, "ba_image", aImage)
+      "clockwise_rotation_to_north_alignment", DBNull.Value, "meters_per_pixel", 0.25D, "ba_image", aImage)
 
     Dim oMap As New MapData(drMap)
     Assert.Equal("Ground floor", oMap.ToString())
     Assert.Equal("", oMap.description)
     Assert.Equal(600D, oMap.height)
+    Assert.Equal(0.25D, oMap.meters_per_pixel)
     Assert.Equal(aImage, oMap.ba_image)
     Assert.Equal("Map", oMap.GetSingularName())
     Assert.Equal("Maps", oMap.GetPluralName())
