@@ -207,7 +207,7 @@ Public Class ReaderLocationData
     reader_id = NullToInteger(drReaderLocation("reader_id"), -1)
     ' Semicolons become commas so that GetLatitude and GetLongitude, which split on commas only,
     ' accept either separator. For example, "51.5;-0.12" is stored as "51.5,-0.12".
-    location_lat_lng = NullToString(drReaderLocation("location_lat_lng")).Replace(";", ",")
+    location_lat_lng = NullToString(drReaderLocation("location_lat_lng"), "").Replace(";", ",")
     If drReaderLocation.Table.Columns.Contains("timestamp") Then timestamp = NullToDate(drReaderLocation("timestamp"))
 
     MyBase.Fill(drReaderLocation)

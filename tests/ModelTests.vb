@@ -78,6 +78,9 @@ Public Class ModelTests
     Assert.Throws(Of IndexOutOfRangeException)(Function() oTimed.GetLongitude())
     Assert.Equal("Reader Location", oTimed.GetSingularName())
     Assert.Equal("Reader Locations", oTimed.GetPluralName())
+
+    Dim oUnplaced As New ReaderLocationData(MakeRow("reader_id", 5, "location_lat_lng", DBNull.Value))
+    Assert.Equal("", oUnplaced.location_lat_lng)
   End Sub
 
   <Fact>
