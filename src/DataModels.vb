@@ -153,7 +153,7 @@ Public Class ReaderData
   End Sub
 
   ''' <summary>
-  ''' Returns Nothing when the row's name is NULL, if NullToString maps NULL to Nothing.
+  ''' Returns Nothing when the row's name is NULL, as NullToString maps NULL to Nothing.
   ''' </summary>
   Public Overrides Function ToString() As String
     Return name
